@@ -10,14 +10,14 @@ Imports Xunit
 Public Class AddInTests
     Private Const ClsidKey As String = "CLSID\{5878c8fe-e577-4ec8-9abe-8ef711fb072c}"
 
-    Private Shared Function Load(ByVal style As InterfaceStyleEnum, ByVal firstTime As Boolean) As Inventor.Application
+    Private Shared Function Load(style As InterfaceStyleEnum, firstTime As Boolean) As Inventor.Application
         Dim app As New Inventor.Application(style)
         Dim addIn As ApplicationAddInServer = New StandardAddInServer
         addIn.Activate(New ApplicationAddInSite With {.Application = app}, firstTime)
         Return app
     End Function
 
-    Private Shared Function Button(ByVal app As Inventor.Application) As ButtonDefinition
+    Private Shared Function Button(app As Inventor.Application) As ButtonDefinition
         Return app.CommandManager.ControlDefinitions.Item("gartalinListWithThumbnails")
     End Function
 
