@@ -84,6 +84,10 @@ Public Class StandardAddInServer
     '             At the time this method is called, the addin is responsible 
     '             for releasing all references to the Inventor Application object
     Public Sub Deactivate() Implements Inventor.ApplicationAddInServer.Deactivate
+        ' Clearing the WithEvents fields unhooks the button-click and application-event handlers.
+        m_createListButton = Nothing
+        m_appEvents = Nothing
+
         'Release Inventor Application object
         Runtime.InteropServices.Marshal.ReleaseComObject(g_inventorApplication)
         ' Cleared so nothing uses the released application object afterwards.
@@ -228,9 +232,9 @@ Public Class StandardAddInServer
                             & "thumbnail image of the part or assembly in the first " _
                             & "column of the table.")
         Catch ex As System.Exception
-            ' A registration failure is reported only through this assertion; the exception is not
-            ' rethrown to the caller.
+            ' A registration failure is asserted and rethrown, so the caller sees it.
             System.Diagnostics.Trace.Assert(False)
+            Throw
         Finally
             ' Close and release object handles.
             If regKey IsNot Nothing Then
@@ -268,14 +272,14 @@ Public Class StandardAddInServer
             'Set information key about addin 
             regKey.SetValue(Nothing, "")
 
-            ' DeleteSubKeyTree throws if its key is missing, which skips every deletion after it.
+            ' False: a missing subkey is passed over, so the deletions after it still run.
             regKey.DeleteSubKeyTree("Implemented Categories\" _
-                                    + "{39AD2B5C-7A29-11D6-8E0A-0010B541CAA8}")
+                                    + "{39AD2B5C-7A29-11D6-8E0A-0010B541CAA8}", False)
 
-            regKey.DeleteSubKeyTree("Settings")
+            regKey.DeleteSubKeyTree("Settings", False)
 
             'Remove information key about addin
-            regKey.DeleteSubKeyTree("Description")
+            regKey.DeleteSubKeyTree("Description", False)
         Catch
             ' no error function provided
         Finally
