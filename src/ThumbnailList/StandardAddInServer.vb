@@ -167,7 +167,6 @@ Public Class StandardAddInServer
 
             'If a sheet is being edited, allow the command to be enabled
             If TypeOf (EditObject) Is Sheet Then
-                Dim thisSheet As Sheet = CType(EditObject, Sheet)
                 m_createListButton.Enabled = True
             End If
         End If
