@@ -255,18 +255,16 @@ Public Class StandardAddInServer
     <ComUnregisterFunctionAttribute()> _
     Public Shared Sub Unregister(ByVal t As Type)
         Dim clientID As String
-        Dim regTopKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot
+        Dim clsRoot As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot
         Dim regKey As Microsoft.Win32.RegistryKey = Nothing
 
         Try
             ' Open the registry key for writing.
             clientID = AddInGuid(t)
 
-            regTopKey = Microsoft.Win32.Registry.ClassesRoot
-
             ' OpenSubKey returns Nothing when the CLSID key is absent; the next call then throws
             ' and the bare Catch ends unregistration silently.
-            regKey = regTopKey.OpenSubKey("CLSID\" & clientID, True)
+            regKey = clsRoot.OpenSubKey("CLSID\" & clientID, True)
 
             'Set information key about addin 
             regKey.SetValue(Nothing, "")
@@ -286,8 +284,8 @@ Public Class StandardAddInServer
             If regKey IsNot Nothing Then
                 regKey.Close()
             End If
-            If regTopKey IsNot Nothing Then
-                regTopKey.Close()
+            If clsRoot IsNot Nothing Then
+                clsRoot.Close()
             End If
 
         End Try
