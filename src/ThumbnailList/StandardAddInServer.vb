@@ -122,8 +122,8 @@ Public Class StandardAddInServer
         ' Now create the button panel for a RibbonTab in the drawing document.
         Dim userInterfaceMgr As UserInterfaceManager = g_inventorApplication.UserInterfaceManager
         ' Item throws if the named ribbon or tab is absent, which aborts Activate.
-        Dim std As Ribbon = userInterfaceMgr.Ribbons.Item("Drawing")
-        Dim mainTab As RibbonTab = std.RibbonTabs.Item("id_TabTools")
+        Dim drawingRibbon As Ribbon = userInterfaceMgr.Ribbons.Item("Drawing")
+        Dim mainTab As RibbonTab = drawingRibbon.RibbonTabs.Item("id_TabTools")
         Dim mainPanel As RibbonPanel = mainTab.RibbonPanels.Add("Report", "gartalinDrawingReportTab", m_ClientID)
 
         ' True shows the large icon.
@@ -135,8 +135,8 @@ Public Class StandardAddInServer
         ' Classic interface here.
         Dim userInterfaceMgr As UserInterfaceManager = g_inventorApplication.UserInterfaceManager
         ' Toolbar used only when the classic interface is active.
-        Dim stdBar As CommandBar = userInterfaceMgr.CommandBars.Item("DLxDrawingAnnotationPanelCmdBar")
-        stdBar.Controls.AddButton(m_createListButton)
+        Dim annotationBar As CommandBar = userInterfaceMgr.CommandBars.Item("DLxDrawingAnnotationPanelCmdBar")
+        annotationBar.Controls.AddButton(m_createListButton)
     End Sub
 
     Private Sub m_createListButton_OnExecute(ByVal Context As Inventor.NameValueMap) Handles m_createListButton.OnExecute
