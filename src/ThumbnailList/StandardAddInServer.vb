@@ -304,7 +304,7 @@ Public Class StandardAddInServer
                 ' Wraps the GUID in braces, e.g. "5878c8fe-e577-4ec8-9abe-8ef711fb072c" becomes
                 ' "{5878c8fe-e577-4ec8-9abe-8ef711fb072c}", the form used both as client ID and as
                 ' the CLSID key name.
-                guid = "{" & attribute.Value.ToString & "}"
+                guid = "{" & attribute.Value & "}"
             Finally
                 ' Assigned in Finally so the property yields whatever guid holds when the Try
                 ' block exits.
